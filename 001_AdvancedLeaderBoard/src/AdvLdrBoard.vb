@@ -114,6 +114,9 @@ Public Class AdvLdrBoard
 
                 gvEvents.DataSource = eventsTbl
                 gvLeaderBoard.DataSource = diversTbl
+                'Mono's grid leaves the designer's AutoSizeColumnsMode unapplied after binding
+                gvEvents.AutoResizeColumns()
+                gvLeaderBoard.AutoResizeColumns()
                 'Clear any selections on the grids
                 gvEvents.ClearSelection()
                 gvLeaderBoard.ClearSelection()
