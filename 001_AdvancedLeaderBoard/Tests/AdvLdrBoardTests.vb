@@ -135,6 +135,8 @@ Public Class AdvLdrBoardTests
             Assert.Equal(30, board.gvLeaderBoard.DefaultCellStyle.Font.Size)
             Assert.Equal(30, board.gvLeaderBoard.ColumnHeadersDefaultCellStyle.Font.Size)
             Assert.True(board.gvLeaderBoard.ColumnHeadersDefaultCellStyle.Font.Bold)
+            'Mono draws a cell's text only where the row holds it with the padding and 4 pixels more.
+            Assert.True(board.gvLeaderBoard.Rows(0).Height >= TextRenderer.MeasureText("A", board.gvLeaderBoard.DefaultCellStyle.Font).Height + 8)
 
             board.btnConfigure.PerformClick()
             Assert.False(board.pnlConfigure.Visible)

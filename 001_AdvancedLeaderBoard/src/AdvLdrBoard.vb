@@ -114,9 +114,7 @@ Public Class AdvLdrBoard
 
                 gvEvents.DataSource = eventsTbl
                 gvLeaderBoard.DataSource = diversTbl
-                'Mono's grid leaves the designer's AutoSizeColumnsMode unapplied after binding
-                gvEvents.AutoResizeColumns()
-                gvLeaderBoard.AutoResizeColumns()
+                FitGridsToFonts()
                 'Clear any selections on the grids
                 gvEvents.ClearSelection()
                 gvLeaderBoard.ClearSelection()
@@ -225,7 +223,24 @@ Public Class AdvLdrBoard
         ' The size box is read-only and limited to 8 to 30 in steps of 2, so Font never receives
         ' an invalid size.
         gvLeaderBoard.DefaultCellStyle.Font = New System.Drawing.Font(gvLeaderBoard.DefaultCellStyle.Font.FontFamily, udFontSize.Value)
+        FitGridsToFonts()
 
+    End Sub
+
+    ''' <summary>
+    ''' Mono's grid applies none of the designer's auto-size modes by itself, and its text needs the
+    ''' cell padding and 4 more pixels of height, or it is not drawn: size rows, headers and columns
+    ''' for the fonts in use.
+    ''' </summary>
+    Private Sub FitGridsToFonts()
+        For Each grid As DataGridView In {gvEvents, gvLeaderBoard}
+            Dim fontHeight As Integer = grid.Columns.Cast(Of DataGridViewColumn).Select(Function(c) TextRenderer.MeasureText("A", If(c.DefaultCellStyle.Font, grid.DefaultCellStyle.Font)).Height).DefaultIfEmpty().Max()
+            For Each row As DataGridViewRow In grid.Rows
+                row.Height = fontHeight + grid.RowsDefaultCellStyle.Padding.Vertical + 4
+            Next
+            grid.ColumnHeadersHeight = TextRenderer.MeasureText("A", grid.ColumnHeadersDefaultCellStyle.Font).Height + 8
+            grid.AutoResizeColumns()
+        Next
     End Sub
 
     Private Sub gvLeaderBoard_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs) Handles gvLeaderBoard.CellFormatting
