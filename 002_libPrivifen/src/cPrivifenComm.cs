@@ -1994,11 +1994,12 @@ namespace libPrivifen
 
             //GUI_TOD
             string stempdate = SerialPort.AsciiByteArrayToString(packet.GetRange(11, 10).ToArray());
-            // Console date at bytes 11 to 20 and time at 21 to 28.
+            // Console date at bytes 11 to 20 and time at 21 to 28, in the 24-hour form that
+            // SET_TOD writes.
             string stemptime = SerialPort.AsciiByteArrayToString(packet.GetRange(21, 8).ToArray());
 
             DateTime dt;
-            if (DateTime.TryParseExact(string.Format("{0} {1}", stempdate, stemptime), "MM/dd/yyyy hh:mm:ss", new CultureInfo("en-US"), DateTimeStyles.None, out dt))
+            if (DateTime.TryParseExact(string.Format("{0} {1}", stempdate, stemptime), "MM/dd/yyyy HH:mm:ss", new CultureInfo("en-US"), DateTimeStyles.None, out dt))
             {
                 // When the console clock differs from this computer's by more than one minute in
                 // either direction, the console is sent this computer's time: 90 s apart triggers
