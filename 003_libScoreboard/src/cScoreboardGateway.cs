@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
+using System.Configuration;
 using System.Data;
 using System.Linq;
 using System.Net;
@@ -223,7 +224,9 @@ namespace libScoreboard
                 Byte[] b = Encoding.ASCII.GetBytes(payload);
                 // A failed send is reported through OnBeaconError instead of thrown, because this
                 // runs on a background thread where an unhandled exception would end the process.
-                beaconListner.Send(b, b.Length, "255.255.255.255", brdPort);
+                // The address is the host's appSettings "libScoreboard.BeaconAddress", by default the
+                // broadcast address.
+                beaconListner.Send(b, b.Length, ConfigurationManager.AppSettings["libScoreboard.BeaconAddress"] ?? "255.255.255.255", brdPort);
             }
             catch (Exception exp)
             {
