@@ -49,45 +49,6 @@ namespace ManageLicense
         string ContactEmail();
     }
 
-    [Guid("34EA5545-2B18-4FA4-86B6-91915A2F1E5F")]
-    [InterfaceType(ComInterfaceType.InterfaceIsDual)]
-
-    public interface iManageLicenseMethods
-    {
-        void ShowLicenseDialog();
-        void LoadLicenseFile(string licensepath);
-        //funtion to Check if license is demo or not
-        bool IsDemo();
-
-        //function to get license information 
-        string LicensedTo();
-        string LicenseType();
-        string LicenseStatus();
-        string AvailableRules();
-        //function to check if License is active 
-        bool IsActive();
-        bool IsExpired();
-        bool IsPastCutOffDate();
-
-        bool eJudgeIsAvailable();
-        bool InChampRunPeriod();
-
-        string LicenseKey();
-        string LicenseState();
-
-        bool HasInternetAccess();
-
-        string ContactName();
-        string ContactEmail();
-    }
-
-    [Guid("98B121DD-F540-4052-B556-3A65FAE92016")]
-    [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
-    [ComVisible(true)]
-    public interface iManageLicenseEvents
-    {
-    }
-
     [ComVisible(true)]
     [ProgId("ManageLicense.melbeDexLicenseManager")]  // This is the ProgID for creating the object (e.g. CreateObject("ManageLicense.melbeDexLicenseManager"))
     [Guid("34EA5545-2B18-4FA4-86B6-91915A2F1E5F")]  // Unique GUID for the class
@@ -125,6 +86,14 @@ namespace ManageLicense
                 _licenseData = value;
             }
         }
+        /// <summary>
+        /// The folder that LoadLicenseFile was given, for the licence dialog to load it again.
+        /// </summary>
+        internal string LicenseFolder
+        {
+            get { return _applicationpath; }
+        }
+
         public void LoadLicenseFile(string licensepath)
         {
             _applicationpath = licensepath;
