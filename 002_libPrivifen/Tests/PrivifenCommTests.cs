@@ -105,8 +105,9 @@ namespace libPrivifen.Tests
         public void NoConsoleAnsweringDisconnectsAfterTheDeadline()
         {
             _comm.Connect();
-            Assert.True(ConsoleStandIn.WaitFor(() => Events.Contains("disconnected"), 13));
-            Assert.Contains(Events, e => e.StartsWith("status [") && e.EndsWith("] Timeout - No response received from Omnisport"));
+            // Disconnected comes first, then the status.
+            Assert.True(ConsoleStandIn.WaitFor(() => Events.Any(e => e.StartsWith("status [") && e.EndsWith("] Timeout - No response received from Omnisport")), 13));
+            Assert.Contains("disconnected", Events);
             Assert.False(_comm.IsConnected);
         }
 
