@@ -83,7 +83,7 @@ namespace libPrivifen.Tests
         {
             using (new ConsoleStandIn("socat", "pty,raw,echo=0,link=/tmp/privifen-tests-com11 pty,raw,echo=0,link=/tmp/privifen-tests-com12"))
             {
-                Assert.True(ConsoleStandIn.WaitFor(() => _comm.AllSerialPorts.Contains("COM12")));
+                Assert.True(ConsoleStandIn.WaitFor(() => _comm.AllSerialPorts.Intersect(new[] { "COM11", "COM12" }).Count() == 2));
                 Assert.Contains("COM11", _comm.AvailableSerialPorts);
                 using (ConsoleStandIn console = ConsoleStandIn.Start("serial /tmp/privifen-tests-com12"))
                 {
