@@ -1,5 +1,7 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
+using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
@@ -14,7 +16,7 @@ using Xunit;
 namespace libScoreboard.Tests
 {
     /// <summary>
-    /// A scoreboard display: a TcpClient on 127.0.0.1 that keeps the text of each SOH…EOT frame.
+    /// A scoreboard display: a TcpClient on 127.0.0.1 that keeps the UTF-8 text of each SOH…EOT frame.
     /// </summary>
     internal sealed class Display : IDisposable
     {
@@ -27,13 +29,14 @@ namespace libScoreboard.Tests
             new Thread(() =>
             {
                 StringBuilder frame = new StringBuilder();
-                byte[] buffer = new byte[4096];
+                StreamReader reader = new StreamReader(_client.GetStream(), Encoding.UTF8);
+                char[] buffer = new char[4096];
                 int count;
                 try
                 {
-                    while ((count = _client.GetStream().Read(buffer, 0, buffer.Length)) > 0)
+                    while ((count = reader.Read(buffer, 0, buffer.Length)) > 0)
                     {
-                        frame.Append(Encoding.ASCII.GetString(buffer, 0, count));
+                        frame.Append(buffer, 0, count);
                         for (int end; (end = frame.ToString().IndexOf('\u0004')) >= 0; frame.Remove(0, end + 1))
                         {
                             lock (_frames) _frames.Add(frame.ToString(0, end + 1));
@@ -126,7 +129,7 @@ namespace libScoreboard.Tests
         {
             using (UdpClient beacon = new UdpClient(new IPEndPoint(IPAddress.Loopback, BeaconPort)))
             {
-                _gateway.ConnectScoreboard(BeaconPort, ServerPort, "Judges table");
+                _gateway.ConnectScoreboard(BeaconPort, ServerPort, "Judges table Zürich");
                 Assert.True(_gateway.IsListening());
                 Assert.False(_gateway.IsConnected());
                 using (ConnectDisplay(1))
@@ -136,12 +139,12 @@ namespace libScoreboard.Tests
 
                 beacon.Client.ReceiveTimeout = 7000;
                 IPEndPoint from = null;
-                JObject announce = JObject.Parse(Encoding.ASCII.GetString(beacon.Receive(ref from)));
+                JObject announce = JObject.Parse(Encoding.UTF8.GetString(beacon.Receive(ref from)));
                 Assert.Equal("melbeDex Server", (string)announce["name"]);
                 Assert.Equal("1.0", (string)announce["version"]);
                 Assert.Equal(JTokenType.Integer, announce["port"].Type);
                 Assert.Equal(ServerPort, (int)announce["port"]);
-                Assert.Equal("Judges table", (string)announce["computerdesc"]);
+                Assert.Equal("Judges table Zürich", (string)announce["computerdesc"]);
                 Assert.Equal(JTokenType.Array, announce["ip"].Type);
                 Assert.DoesNotContain("127.0.0.1", announce["ip"].Values<string>());
             }
@@ -181,6 +184,33 @@ namespace libScoreboard.Tests
                 Assert.Contains("\"divedd\":2.4,", display.Frames[1]);
                 Assert.Contains("\"awardj1\":7.0,\"awardj2\":7.5,\"awardj3\":7.0,\"awardj4\":6.5,", display.Frames[1]);
                 Assert.Contains("\"divetotal\":50.40,\"runningtotal\":98.50}", display.Frames[1]);
+            }
+        }
+
+        [Fact]
+        public void MessagesAreJsonUnderACommaCultureAndKeepAccentedNames()
+        {
+            CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                _gateway.ConnectScoreboard(BeaconPort, ServerPort, "Judges table");
+                using (Display display = ConnectDisplay(1))
+                {
+                    _gateway.SendDiverOnBoard("Zoë", "Müller", "ESC", "East Side", "1M", 2, 41f, "201A", 1.5f, "Back Dive Straight", 3, "", "");
+                    SendScoredDive();
+                    SendLeaderboard();
+                    Assert.True(WaitFor(() => display.Frames.Count == 3));
+                    List<JObject> messages = display.Messages;
+                    Assert.Equal("Zoë Müller", (string)messages[0]["firstname"] + " " + (string)messages[0]["lastname"]);
+                    Assert.Equal(1.5, (double)messages[0]["divedd"]);
+                    Assert.Equal(7.5, (double)messages[1]["awardj2"]);
+                    Assert.Equal(98.5, (double)messages[2]["divers"][0]["currentscore"]);
+                }
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = culture;
             }
         }
 

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Configuration;
 using System.Data;
+using System.Globalization;
 using System.Linq;
 using System.Net;
 using System.Net.NetworkInformation;
@@ -86,7 +87,6 @@ namespace libScoreboard
         private string _compdesc;
 
                            
-        private static nsoftware.IPWorks.Json json = null;
         private static nsoftware.IPWorks.Tcpserver tcpserver = null;
         private bool _islistening = false;
         private bool _isconnected = false;
@@ -175,7 +175,8 @@ namespace libScoreboard
         /// </summary>
         private void Beacon(int serverPort)
         {
-            json = new nsoftware.IPWorks.Json();
+            // Each beacon builds its payload in its own writer, so two beacon threads never share one.
+            nsoftware.IPWorks.Json json = new nsoftware.IPWorks.Json();
 
             int brdPort = (int)_beaconport;
             UdpClient beaconListner = new UdpClient();
@@ -196,7 +197,8 @@ namespace libScoreboard
             json.StartArray();
             foreach (NetworkInterface addr in NetworkInterface.GetAllNetworkInterfaces())
             {
-                if (addr.OperationalStatus == OperationalStatus.Up)
+                // An adapter without IPv4, such as an IPv6 tunnel, has no IPv4 properties to read.
+                if (addr.OperationalStatus == OperationalStatus.Up && addr.Supports(NetworkInterfaceComponent.IPv4))
                 {
                     int currindex = addr.GetIPProperties().GetIPv4Properties().Index;
                     if (NetworkInterface.LoopbackInterfaceIndex != currindex)
@@ -221,7 +223,7 @@ namespace libScoreboard
             String payload = json.OutputData;
             try
             {
-                Byte[] b = Encoding.ASCII.GetBytes(payload);
+                Byte[] b = Encoding.UTF8.GetBytes(payload);
                 // A failed send is reported through OnBeaconError instead of thrown, because this
                 // runs on a background thread where an unhandled exception would end the process.
                 // The address is the host's appSettings "libScoreboard.BeaconAddress", by default the
@@ -231,6 +233,10 @@ namespace libScoreboard
             catch (Exception exp)
             {
                 OnBeaconError?.Invoke(exp.Message);
+            }
+            finally
+            {
+                beaconListner.Close();
             }
         }
 
@@ -364,29 +370,29 @@ namespace libScoreboard
             json.PutProperty("boardlevel", BoardLevel, 2);
             json.PutProperty("currentround", CurrentRound.ToString(), 3);
             json.PutProperty("divenum", DiveNum, 2);
-            json.PutProperty("divedd", DiveDD.ToString("0.0"), 3);
+            json.PutProperty("divedd", DiveDD.ToString("0.0", CultureInfo.InvariantCulture), 3);
             json.PutProperty("divedesc", DiveDesc, 2);
             json.PutProperty("diverorder", DiverOrder.ToString(), 3);
             json.PutProperty("partnerfirstname", PartnerFirstName, 2);
             json.PutProperty("partnerlastname", PartnerLastName, 2);
-            json.PutProperty("awardj1", AwardJ1.ToString("0.0"), 3);
-            json.PutProperty("awardj2", AwardJ2.ToString("0.0"), 3);
-            json.PutProperty("awardj3", AwardJ3.ToString("0.0"), 3);
-            json.PutProperty("awardj4", AwardJ4.ToString("0.0"), 3);
-            json.PutProperty("awardj5", AwardJ5.ToString("0.0"), 3);
-            json.PutProperty("awardj6", AwardJ6.ToString("0.0"), 3);
-            json.PutProperty("awardj7", AwardJ7.ToString("0.0"), 3);
-            json.PutProperty("awardj8", AwardJ8.ToString("0.0"), 3);
-            json.PutProperty("awardj9", AwardJ9.ToString("0.0"), 3);
-            json.PutProperty("divetotal", DiveTotal.ToString("0.00"), 3);
-            json.PutProperty("runningtotal", RunningTotal.ToString("0.00"), 3);
+            json.PutProperty("awardj1", AwardJ1.ToString("0.0", CultureInfo.InvariantCulture), 3);
+            json.PutProperty("awardj2", AwardJ2.ToString("0.0", CultureInfo.InvariantCulture), 3);
+            json.PutProperty("awardj3", AwardJ3.ToString("0.0", CultureInfo.InvariantCulture), 3);
+            json.PutProperty("awardj4", AwardJ4.ToString("0.0", CultureInfo.InvariantCulture), 3);
+            json.PutProperty("awardj5", AwardJ5.ToString("0.0", CultureInfo.InvariantCulture), 3);
+            json.PutProperty("awardj6", AwardJ6.ToString("0.0", CultureInfo.InvariantCulture), 3);
+            json.PutProperty("awardj7", AwardJ7.ToString("0.0", CultureInfo.InvariantCulture), 3);
+            json.PutProperty("awardj8", AwardJ8.ToString("0.0", CultureInfo.InvariantCulture), 3);
+            json.PutProperty("awardj9", AwardJ9.ToString("0.0", CultureInfo.InvariantCulture), 3);
+            json.PutProperty("divetotal", DiveTotal.ToString("0.00", CultureInfo.InvariantCulture), 3);
+            json.PutProperty("runningtotal", RunningTotal.ToString("0.00", CultureInfo.InvariantCulture), 3);
             json.EndObject();
             json.Flush();
 
-            // The JSON text is kept for GetJSONData and the ASCII bytes are cached so the same
+            // The JSON text is kept for GetJSONData and the UTF-8 bytes are cached so the same
             // message can be replayed to displays that connect later.
             jsonScoredDive = json.OutputData;
-            cacheScoredDive = Encoding.ASCII.GetBytes(jsonScoredDive);            
+            cacheScoredDive = Encoding.UTF8.GetBytes(jsonScoredDive);            
             SendDataToAllClients(cacheScoredDive);
         }
 
@@ -415,9 +421,9 @@ namespace libScoreboard
             json.PutProperty("teamname", Teamname, 2);
             json.PutProperty("boardlevel", BoardLevel, 2);
             json.PutProperty("currentround", CurrentRound.ToString(), 3);
-            json.PutProperty("currentscore", CurrentScore.ToString("0.00"), 3);
+            json.PutProperty("currentscore", CurrentScore.ToString("0.00", CultureInfo.InvariantCulture), 3);
             json.PutProperty("divenum", DiveNum, 2);
-            json.PutProperty("divedd", DiveDD.ToString("0.0"), 3);
+            json.PutProperty("divedd", DiveDD.ToString("0.0", CultureInfo.InvariantCulture), 3);
             json.PutProperty("divedesc", DiveDesc, 2);
             json.PutProperty("diverorder", DiverOrder.ToString(), 3);
             json.PutProperty("partnerfirstname", PartnerFirstName, 2);
@@ -426,7 +432,7 @@ namespace libScoreboard
             json.Flush();
 
             jsonNextDiver = json.OutputData;
-            cacheNextDiver = Encoding.ASCII.GetBytes(jsonNextDiver);            
+            cacheNextDiver = Encoding.UTF8.GetBytes(jsonNextDiver);            
             SendDataToAllClients(cacheNextDiver);
         }
 
@@ -505,7 +511,7 @@ namespace libScoreboard
             json.Flush();
 
             jsonStartlist = json.OutputData;            
-            cacheStartlist = Encoding.ASCII.GetBytes(jsonStartlist);     
+            cacheStartlist = Encoding.UTF8.GetBytes(jsonStartlist);     
 
             SendDataToAllClients(cacheStartlist);
         }
@@ -565,7 +571,7 @@ namespace libScoreboard
                 jLDiver.PutProperty("partnerfirstname", ldr.PartnerFirstName, 2);
                 jLDiver.PutProperty("partnerlastname", ldr.PartnerLastName, 2);
                 jLDiver.PutProperty("diverorder", ldr.DiverOrder.ToString(), 3);
-                jLDiver.PutProperty("currentscore", ldr.CurrentScore.ToString("0.00"), 3);
+                jLDiver.PutProperty("currentscore", ldr.CurrentScore.ToString("0.00", CultureInfo.InvariantCulture), 3);
                 jLDiver.PutProperty("diverrank", ldr.DiverRank.ToString(), 3);
                 jLDiver.PutProperty("iscut", ldr.IsCut, 2);
                 jLDiver.PutProperty("dovethisround", ldr.DoveThisRound, 2);
@@ -579,7 +585,7 @@ namespace libScoreboard
             json.Flush();
 
             jsonLeaderboard = json.OutputData;            
-            cacheLeaderboard = Encoding.ASCII.GetBytes(jsonLeaderboard);            
+            cacheLeaderboard = Encoding.UTF8.GetBytes(jsonLeaderboard);            
             SendDataToAllClients(cacheLeaderboard);
         }
 
@@ -604,7 +610,7 @@ namespace libScoreboard
         }
 
         /// <summary>
-        /// Each message is framed as SOH (0x01), the ASCII JSON, then EOT (0x04), so a receiver can
+        /// Each message is framed as SOH (0x01), the UTF-8 JSON, then EOT (0x04), so a receiver can
         /// split the TCP stream into messages; a 100-byte payload becomes 102 bytes.
         /// </summary>
         private void SendDataToAllClients(byte[] datapacket)
