@@ -74,6 +74,9 @@ namespace libPrivifen
 
         private List<cStatusMessages> _msgHistory = new List<cStatusMessages>();
         private List<cStatusMessages> _errorMsgs = new List<cStatusMessages>();
+        // Guards the message, error and packet logs, which timer and receive threads write while
+        // the host reads MessageHistory.
+        private readonly object _historyLock = new object();
         private int _maxmsghistory = 1000;
         private int _maxerrorhistory = 200;
 
@@ -107,6 +110,9 @@ namespace libPrivifen
 
         System.Timers.Timer timeout;
         System.Timers.Timer heartbeat;
+        // Guards the heartbeat field, which Connect and Disconnect clear on another thread while a
+        // tick may be using it.
+        private readonly object _heartbeatLock = new object();
         #endregion
 
         public cPrivifenComm()
@@ -214,40 +220,43 @@ namespace libPrivifen
             get
             {
                 List<string> results = new List<string>();
-                if (_bdetailedLogging == false)
+                lock (_historyLock)
                 {
-                    if (_msgHistory.Count() != 0)
+                    if (_bdetailedLogging == false)
                     {
-                        results.AddRange(_msgHistory.Where(a=>a.IsDebug==false).Select(m => m.StatusMessage).ToList());
-                    }
+                        if (_msgHistory.Count() != 0)
+                        {
+                            results.AddRange(_msgHistory.Where(a=>a.IsDebug==false).Select(m => m.StatusMessage).ToList());
+                        }
 
-                    if (_errorMsgs.Count() != 0)
-                    {
-                        results.AddRange(_errorMsgs.Where(a=>a.IsDebug==false).Select(e => e.StatusMessage).ToList());
+                        if (_errorMsgs.Count() != 0)
+                        {
+                            results.AddRange(_errorMsgs.Where(a=>a.IsDebug==false).Select(e => e.StatusMessage).ToList());
+                        }
                     }
-                }
-                else
-                {
-                    if (_msgHistory.Count() != 0)
+                    else
                     {
-                        results.AddRange(_msgHistory.Select(m => m.StatusMessage).ToList());
-                    }
+                        if (_msgHistory.Count() != 0)
+                        {
+                            results.AddRange(_msgHistory.Select(m => m.StatusMessage).ToList());
+                        }
 
-                    if (_errorMsgs.Count() != 0)
-                    {
-                        results.AddRange(_errorMsgs.Select(e => e.StatusMessage).ToList());
-                    }
+                        if (_errorMsgs.Count() != 0)
+                        {
+                            results.AddRange(_errorMsgs.Select(e => e.StatusMessage).ToList());
+                        }
 
-                    if (_sentpackets.Count() != 0)
-                    {
-                        results.AddRange(_sentpackets);
-                    }
+                        if (_sentpackets.Count() != 0)
+                        {
+                            results.AddRange(_sentpackets);
+                        }
 
-                    if (_rcvdpackets.Count() != 0)
-                    {
-                        results.AddRange(_rcvdpackets);
-                    }
+                        if (_rcvdpackets.Count() != 0)
+                        {
+                            results.AddRange(_rcvdpackets);
+                        }
 
+                    }
                 }
 
                 if (results.Count()!=0)
@@ -268,8 +277,11 @@ namespace libPrivifen
         private void AddErrorMessage(string errorMsg)
         {
             string smsg = string.Format("[{0}] ERROR: {1}", DateTime.Now.ToString("HH:mm:ss.fff"), errorMsg);
-            _errorMsgs.Add(new cStatusMessages(true, smsg));
-            if (_errorMsgs.Count() >= _maxerrorhistory) { _errorMsgs.RemoveAt(0); }
+            lock (_historyLock)
+            {
+                _errorMsgs.Add(new cStatusMessages(true, smsg));
+                if (_errorMsgs.Count() >= _maxerrorhistory) { _errorMsgs.RemoveAt(0); }
+            }
             // Every recorded line blocks the calling thread for 20 ms, including inside timer
             // ticks and received-packet handling.
             Thread.Sleep(20);
@@ -285,8 +297,11 @@ namespace libPrivifen
             if (_bdetailedLogging || isDebug == false)
             {
                 string errorMsg = string.Format("[{0}] {1}", DateTime.Now.ToString("HH:mm:ss.fff"), newMsg);
-                _errorMsgs.Add(new cStatusMessages(isDebug, errorMsg));
-                if (_errorMsgs.Count() >= _maxmsghistory) { _errorMsgs.RemoveAt(0); }
+                lock (_historyLock)
+                {
+                    _errorMsgs.Add(new cStatusMessages(isDebug, errorMsg));
+                    if (_errorMsgs.Count() >= _maxerrorhistory) { _errorMsgs.RemoveAt(0); }
+                }
 
                 Thread.Sleep(20);
                 OnStatusMessage(errorMsg);
@@ -302,8 +317,11 @@ namespace libPrivifen
         private void AddStatusMessage(string newMsg)
         {
             string stat = string.Format("[{0}] {1}", DateTime.Now.ToString("HH:mm:ss.fff"), newMsg);
-            _msgHistory.Add(new cStatusMessages(true, stat));
-            if (_msgHistory.Count() >= _maxmsghistory) { _msgHistory.RemoveAt(0); }
+            lock (_historyLock)
+            {
+                _msgHistory.Add(new cStatusMessages(true, stat));
+                if (_msgHistory.Count() >= _maxmsghistory) { _msgHistory.RemoveAt(0); }
+            }
 
             Thread.Sleep(20);
             if (_bdetailedLogging)  {OnStatusMessage(stat); }
@@ -318,8 +336,11 @@ namespace libPrivifen
             if (_bdetailedLogging || isDebug == false)
             {
                 string stat = string.Format("[{0}] {1}", DateTime.Now.ToString("HH:mm:ss.fff"), newMsg);
-                _msgHistory.Add(new cStatusMessages(isDebug, stat));
-                if (_msgHistory.Count() >= _maxmsghistory) { _msgHistory.RemoveAt(0); }
+                lock (_historyLock)
+                {
+                    _msgHistory.Add(new cStatusMessages(isDebug, stat));
+                    if (_msgHistory.Count() >= _maxmsghistory) { _msgHistory.RemoveAt(0); }
+                }
 
                 Thread.Sleep(20);
                 OnStatusMessage(stat);
@@ -461,12 +482,13 @@ namespace libPrivifen
         {
             try
             {
-                if (heartbeat != null)
+                System.Timers.Timer stopped;
+                lock (_heartbeatLock) { stopped = heartbeat; heartbeat = null; }
+                if (stopped != null)
                 {
-                    heartbeat.Stop();
-                    heartbeat.Enabled = false;
-                    heartbeat.Dispose();
-                    heartbeat = null;
+                    stopped.Stop();
+                    stopped.Enabled = false;
+                    stopped.Dispose();
                     AddStatusMessage("HEARTBEAT stopped", true);
                 }
             }
@@ -478,7 +500,7 @@ namespace libPrivifen
 
         private void OnHeartbeatTimerTick(Object source, ElapsedEventArgs e)
         {
-            if (heartbeat!=null) { heartbeat.Stop(); }
+            lock (_heartbeatLock) { if (heartbeat!=null) { heartbeat.Stop(); } }
 
             if (comobject != null && comobject.IsConnected)
             {
@@ -529,7 +551,7 @@ namespace libPrivifen
                     _initialCurrentDiverPacketSent = true;
                     _heartbeatcounter = 0;
                     //set the heartbeat to 3 seconds
-                    heartbeat.Interval = 3000;
+                    lock (_heartbeatLock) { if (heartbeat != null) { heartbeat.Interval = 3000; } }
 
                     //get the version
                     Thread.Sleep(100);
@@ -542,9 +564,9 @@ namespace libPrivifen
                     DisposeConnectionTimeoutTimer();
                     OnConnected();
                 }
-                // Restarted only while connected. When the link is down the timer stays stopped
-                // until StartHeartbeatTimer runs again.
-                heartbeat.Start();
+                // Restarted only while connected, and not once Connect or Disconnect has disposed it.
+                // When the link is down the timer stays stopped until StartHeartbeatTimer runs again.
+                lock (_heartbeatLock) { if (heartbeat != null) { heartbeat.Start(); } }
             }
             else
             {
@@ -604,8 +626,8 @@ namespace libPrivifen
         /// <summary>
         /// Sends ACCESS straight to comobject, which, unlike SendPacket, does not require
         /// comobject.IsConnected. _isconnected is cleared and the 10 s deadline armed, so without a
-        /// matching ACCESS reply the attempt is disconnected. With no computer address set, nothing
-        /// is sent and no deadline is armed here.
+        /// matching ACCESS reply, or when the handshake after it stalls, the attempt is
+        /// disconnected. With no computer address set, nothing is sent and no deadline is armed here.
         /// </summary>
         private void Comobject_RequestAccess(object sender, EventArgs e)
         {
@@ -627,8 +649,11 @@ namespace libPrivifen
                     {
                         System.Globalization.CultureInfo culture = System.Globalization.CultureInfo.InvariantCulture;
                         string sentpkt = string.Format("[{0}]  S {1} :Length({2})", DateTime.Now.ToString("HH:mm:ss.fff"), SerialPort.ReplaceControlCharacters(accessstring), accessstring.Length);
-                        _sentpackets.Add(sentpkt);
-                        if (_sentpackets.Count > _maxPacketHistoryLength)  { _sentpackets.RemoveAt(0); }
+                        lock (_historyLock)
+                        {
+                            _sentpackets.Add(sentpkt);
+                            if (_sentpackets.Count > _maxPacketHistoryLength)  { _sentpackets.RemoveAt(0); }
+                        }
                         _isconnected = false;
                         StartConnectionTimeoutTimer();
                         AddStatusMessage(string.Format("sending ACCESS packet [{0}]", intdltname.ToString()));
@@ -1192,8 +1217,8 @@ namespace libPrivifen
                 // from this computer's clock.
                 dp.Append("018");
                 dp.Append('\u0002');
-                dp.Append(DateTime.Now.ToString("MM/dd/yyyy"));
-                dp.Append(DateTime.Now.ToString("HH:mm:ss"));
+                dp.Append(DateTime.Now.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture));
+                dp.Append(DateTime.Now.ToString("HH:mm:ss", CultureInfo.InvariantCulture));
                 hs.Append(dp.ToString());
                 hs.Append(dp.ToString().CalculateCRC());
                 hs.Append('\u0004');
@@ -1443,8 +1468,11 @@ namespace libPrivifen
                     if (!comobject.IsConnected) { AddStatusMessage("ObdeniaCom.SendPacket - comobject.IsConnected = false"); }
 
                     string sentpkt = string.Format("S {0} :Length({1})", SerialPort.ReplaceControlCharacters(packetstring), packetstring.Length);
-                    _sentpackets.Add(sentpkt);
-                    if (_sentpackets.Count > _maxPacketHistoryLength) { _sentpackets.RemoveAt(0); }
+                    lock (_historyLock)
+                    {
+                        _sentpackets.Add(sentpkt);
+                        if (_sentpackets.Count > _maxPacketHistoryLength) { _sentpackets.RemoveAt(0); }
+                    }
                     AddStatusMessage(sentpkt);
                     comobject.SendPacket(packetstring);
                     AddStatusMessage(string.Format("ObdeniaCom.SendPacket - packet [{0}] sent", intdltname.ToString()));
@@ -1543,8 +1571,11 @@ namespace libPrivifen
 
                             System.Globalization.CultureInfo culture = System.Globalization.CultureInfo.InvariantCulture;
                             string recvpkt = string.Format("R {0} :Length({1})", sactpkt, ilen);
-                            _rcvdpackets.Add(recvpkt);
-                            if (_rcvdpackets.Count > _maxPacketHistoryLength) { _rcvdpackets.RemoveAt(0); }
+                            lock (_historyLock)
+                            {
+                                _rcvdpackets.Add(recvpkt);
+                                if (_rcvdpackets.Count > _maxPacketHistoryLength) { _rcvdpackets.RemoveAt(0); }
+                            }
                             AddStatusMessage(recvpkt);
 
                             if (PacketChecksumValid(packet) == false)
@@ -2046,11 +2077,6 @@ namespace libPrivifen
                                 int.TryParse(ip.Substring(6, 3), out octet3);
                                 int.TryParse(ip.Substring(9, 3), out octet4);
                                 _omniIPAddress = string.Format("{0}.{1}.{2}.{3}", octet1, octet2, octet3, octet4);
-
-                                // The connection timeout checks only this flag, so from here on it
-                                // disposes itself instead of disconnecting, even before the
-                                // STARTUP exchange has finished.
-                                _isconnected = true;
 
                                 comobject.AssignIPAddresses(_omniIPAddress, _computeripaddress);
 
