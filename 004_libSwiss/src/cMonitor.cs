@@ -60,7 +60,8 @@ namespace libSwiss
             }
             else
             {
-                //Start monitor
+                //Start monitor, stopping a watcher that an earlier TurnOn left running
+                DisableMonitor();
                 fsw = new FileSystemWatcher(_filepath);
                 fsw.Filter = _filename;
                 fsw.NotifyFilter = NotifyFilters.Size | NotifyFilters.LastWrite | NotifyFilters.LastAccess;
@@ -113,6 +114,7 @@ namespace libSwiss
                 fsw.Changed -= Fsw_Changed;
                 fsw.Error -= Fsw_Error;
                 fsw.Deleted -= Fsw_Deleted;
+                fsw.Dispose();
                 fsw = null;
             }
             _enabled = false;

@@ -158,6 +158,7 @@ namespace libSwiss
             {
                 sFolder = fbl.SelectedPath;
             }
+            fbl.Dispose();
             return sFolder;
         }
     }
