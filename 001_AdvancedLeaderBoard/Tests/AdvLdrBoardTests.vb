@@ -104,19 +104,18 @@ Public Class AdvLdrBoardTests
     End Sub
 
     <Fact>
-    Public Sub SavedMeetFileIsShownAgainAndDeletingOrRenamingALiveFileClosesTheBoard()
+    Public Sub SavedMeetFileIsShownAgainAndDeletingOrRenamingItClosesTheBoard()
         Dim file As String = Path.Combine(_folder, "meet.live")
-        Dim other As String = Path.Combine(_folder, "other.live")
         IO.File.Copy(_sample, file)
-        IO.File.Copy(_sample, other)
         Dim board As AdvLdrBoard = OpenBoard(file)
         IO.File.WriteAllText(file, IO.File.ReadAllText(_sample).Replace("Winter Invitational", "Spring Open").Replace("<totalscore>152.35", "<totalscore>160.00"))
         Assert.True(WaitFor(Function() board.Text = "Live Event Results for Spring Open"))
         Assert.Equal("160.00", board.gvLeaderBoard.Rows(0).Cells("colTotalScore").FormattedValue)
 
-        IO.File.Delete(other)
+        IO.File.Delete(file)
         Assert.True(WaitFor(Function() board.IsDisposed))
 
+        IO.File.Copy(_sample, file)
         board = OpenBoard(file)
         IO.File.Move(file, Path.Combine(_folder, "renamed.live"))
         Assert.True(WaitFor(Function() board.IsDisposed))

@@ -123,7 +123,8 @@ Public Class AdvLdrBoard
 
 
         Catch ex As Exception
-            Dim sExMessage As String = ex.Message
+            ' The grids keep the previous load, and the title tells that the file could not be read.
+            Text = String.Format("Unable to read {0}: {1}", Path.GetFileName(sFile), ex.Message)
         End Try
     End Sub
 
@@ -406,17 +407,18 @@ Public Class AdvLdrBoard
     End Sub
 
     ''' <summary>
-    ''' Deleting any watched .live file in the folder closes the board, not only the bound file.
+    ''' Deleting the bound meet file closes the board; other .live files in the folder leave it open.
+    ''' The watcher covers that one folder only, so the file names are compared.
     ''' </summary>
     Private Sub fswLeaderboard_Deleted(sender As Object, e As FileSystemEventArgs) Handles fswLeaderboard.Deleted
-        Close()
+        If String.Equals(Path.GetFileName(e.Name), Path.GetFileName(_sFile), StringComparison.OrdinalIgnoreCase) Then Close()
     End Sub
 
     ''' <summary>
-    ''' Renaming a watched file also closes the board, because the board keeps reading the path it
-    ''' was given at start.
+    ''' Renaming the bound meet file also closes the board, because the board keeps reading the path
+    ''' it was given at start.
     ''' </summary>
     Private Sub fswLeaderboard_Renamed(sender As Object, e As RenamedEventArgs) Handles fswLeaderboard.Renamed
-        Close()
+        If String.Equals(Path.GetFileName(e.OldName), Path.GetFileName(_sFile), StringComparison.OrdinalIgnoreCase) Then Close()
     End Sub
 End Class
