@@ -23,10 +23,10 @@ Public Class AdvLdrBoard
             'Update the version text
             lblVersion.Text = String.Format("Advanced Leaderboard Version {0}", Application.ProductVersion)
             'Add a filesystemwatcher to monitor if a meet changes (saved)
-            Dim dirName As DirectoryInfo = New DirectoryInfo(_sFile)
+            Dim meetFile As DirectoryInfo = New DirectoryInfo(_sFile)
             ' The watcher takes the folder that contains the meet file, and its designer filter is
             ' "*.live". A save to any .live file in that folder rebinds from _sFile.
-            fswLeaderboard.Path = dirName.Parent.FullName()
+            fswLeaderboard.Path = meetFile.Parent.FullName()
         Else
             MsgBox("Unable to launch the advanced leader board because the parameters are incorrect.", MsgBoxStyle.Critical, "Incorrect Parameters")
             ' Closing inside Load ends the form before it is shown.
@@ -294,7 +294,6 @@ Public Class AdvLdrBoard
                 End Select
 
         Catch ex As Exception
-            Dim sException As String = ex.Message
         End Try
     End Sub
 
