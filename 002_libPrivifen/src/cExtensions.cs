@@ -126,7 +126,7 @@ namespace libPrivifen
         /// </summary>
         public static string CalculateCRC(this byte[] bData)
         {
-            var asciiString = new[] { "0", "1", "2", "3", "4", "5", "6", "7", "8", "9", "A", "B", "C", "D", "E", "F", };
+            var hexDigits = new[] { "0", "1", "2", "3", "4", "5", "6", "7", "8", "9", "A", "B", "C", "D", "E", "F", };
             uint uiSum = 0;
             foreach (uint b in bData)
                 uiSum += b;
@@ -136,12 +136,12 @@ namespace libPrivifen
             uint crc1 = uiSum >> 4;
             uint crc2 = uiSum & 15;
 
-            return asciiString[crc1] + asciiString[crc2];
+            return hexDigits[crc1] + hexDigits[crc2];
         }
 
         public static string CalculateCRC(this string sData)
         {
-            var asciiString = new[] { "0", "1", "2", "3", "4", "5", "6", "7", "8", "9", "A", "B", "C", "D", "E", "F", };
+            var hexDigits = new[] { "0", "1", "2", "3", "4", "5", "6", "7", "8", "9", "A", "B", "C", "D", "E", "F", };
             uint uiSum = 0;
             // Encoding.ASCII turns characters outside ASCII into '?' before summing.
             foreach (uint b in Encoding.ASCII.GetBytes(sData))
@@ -152,7 +152,7 @@ namespace libPrivifen
             uint crc1 = uiSum >> 4;
             uint crc2 = uiSum & 15;
 
-            return asciiString[crc1] + asciiString[crc2];
+            return hexDigits[crc1] + hexDigits[crc2];
         }
     }
 }

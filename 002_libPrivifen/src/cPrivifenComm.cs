@@ -533,7 +533,7 @@ namespace libPrivifen
                     // Needs SetEventInformation, both CurrentNextDiver calls and the leaderboard
                     // and overtake slots to be filled beforehand, since GetDataString reads them
                     // all.
-                    cR_GUI_DIVE_SCOREBOARD pkt2 = new cR_GUI_DIVE_SCOREBOARD(1); //1 = New Diver Packet
+                    cR_GUI_DIVE_SCOREBOARD pkt2 = new cR_GUI_DIVE_SCOREBOARD((int)Globals.PacketTypeEnum.NEWDIVER);
                     pkt2.EventInfo = _event;
                     pkt2.CurrentDiver = _curdiver;
                     pkt2.NextDiver = _nextdiver;
@@ -641,13 +641,12 @@ namespace libPrivifen
                 {
 
                     string spkt = accessstring.Length >= 5 ? accessstring.Substring(1, 4) : string.Empty;
-                    Globals.SentPacketTypeEnum intdltname;
-                    if (Enum.TryParse(spkt, out intdltname)) { AddStatusMessage(string.Format("sending packet [{0}]", intdltname.ToString()), true); }
+                    Globals.SentPacketTypeEnum packetType;
+                    if (Enum.TryParse(spkt, out packetType)) { AddStatusMessage(string.Format("sending packet [{0}]", packetType.ToString()), true); }
                     else { AddStatusMessage(string.Format("Unable to determine packet type to send: [{0}]", spkt), true); }
 
                     if (comobject != null)
                     {
-                        System.Globalization.CultureInfo culture = System.Globalization.CultureInfo.InvariantCulture;
                         string sentpkt = string.Format("[{0}]  S {1} :Length({2})", DateTime.Now.ToString("HH:mm:ss.fff"), SerialPort.ReplaceControlCharacters(accessstring), accessstring.Length);
                         lock (_historyLock)
                         {
@@ -656,7 +655,7 @@ namespace libPrivifen
                         }
                         _isconnected = false;
                         StartConnectionTimeoutTimer();
-                        AddStatusMessage(string.Format("sending ACCESS packet [{0}]", intdltname.ToString()));
+                        AddStatusMessage(string.Format("sending ACCESS packet [{0}]", packetType.ToString()));
                         AddStatusMessage(sentpkt);
                         comobject.SendPacket(accessstring);
                     }
@@ -844,12 +843,10 @@ namespace libPrivifen
 
             if (sCurrentOrNext == "CURRENT")
             {
-                _curdiver = null;
                 _curdiver = diver;
             }
             else
             {
-                _nextdiver = null;
                 _nextdiver = diver;
             }
 
@@ -1456,14 +1453,13 @@ namespace libPrivifen
                 // strings as numbers, so 0061 maps to the member whose value is 61. A number with
                 // no matching member still parses and is logged as plain digits.
                 string spkt = packetstring.Length >= 5 ? packetstring.Substring(1, 4) : string.Empty;
-                Globals.SentPacketTypeEnum intdltname;
-                if (Enum.TryParse(spkt, out intdltname)) { AddStatusMessage(string.Format("ObdeniaCom.SendPacket - sending packet [{0}]", intdltname.ToString())); }
+                Globals.SentPacketTypeEnum packetType;
+                if (Enum.TryParse(spkt, out packetType)) { AddStatusMessage(string.Format("ObdeniaCom.SendPacket - sending packet [{0}]", packetType.ToString())); }
                 else { AddStatusMessage(string.Format("ObdeniaCom.Unable to determine packet type to send: [{0}]", spkt)); }
 
                 if (comobject != null && comobject.IsConnected)
                 {
-                    if (intdltname == Globals.SentPacketTypeEnum.R_GUI_ACCESS) {comobject.IsConnected = false;} //set this so next packet will get buffered
-                    System.Globalization.CultureInfo culture = System.Globalization.CultureInfo.InvariantCulture;
+                    if (packetType == Globals.SentPacketTypeEnum.R_GUI_ACCESS) {comobject.IsConnected = false;} //set this so next packet will get buffered
                     if (comobject.IsConnected) { AddStatusMessage("ObdeniaCom.SendPacket - comobject.IsConnected = true"); }
                     if (!comobject.IsConnected) { AddStatusMessage("ObdeniaCom.SendPacket - comobject.IsConnected = false"); }
 
@@ -1475,7 +1471,7 @@ namespace libPrivifen
                     }
                     AddStatusMessage(sentpkt);
                     comobject.SendPacket(packetstring);
-                    AddStatusMessage(string.Format("ObdeniaCom.SendPacket - packet [{0}] sent", intdltname.ToString()));
+                    AddStatusMessage(string.Format("ObdeniaCom.SendPacket - packet [{0}] sent", packetType.ToString()));
                    
                 }
                 else
@@ -1569,7 +1565,6 @@ namespace libPrivifen
 
                             string sactpkt = SerialPort.ReplaceControlCharacters(SerialPort.AsciiByteArrayToString(packet.ToArray())); //before checksum is checked to see if it's not bad
 
-                            System.Globalization.CultureInfo culture = System.Globalization.CultureInfo.InvariantCulture;
                             string recvpkt = string.Format("R {0} :Length({1})", sactpkt, ilen);
                             lock (_historyLock)
                             {
@@ -1588,17 +1583,17 @@ namespace libPrivifen
                                 // 7 to 9 the 3-digit length, and 10 the STX; data starts at 11.
                                 // Every handler below indexes from this layout.
                                 string spkt = ilen >= 5 ? SerialPort.AsciiByteArrayToString(packet.GetRange(1, 4).ToArray()) : string.Empty;
-                                Globals.ReceivedPacketTypeEnum intdltname;
-                                if (Enum.TryParse(spkt, out intdltname))
+                                Globals.ReceivedPacketTypeEnum packetType;
+                                if (Enum.TryParse(spkt, out packetType))
                                 {
-                                    AddStatusMessage(string.Format("packet [{0}] received", intdltname.ToString()));
+                                    AddStatusMessage(string.Format("packet [{0}] received", packetType.ToString()));
                                 }
                                 else
                                 {
                                     AddStatusMessage(string.Format("Unable to determine packet type: [{0}]", spkt));
                                 }
 
-                                switch (intdltname)
+                                switch (packetType)
                                 {
                                     case Globals.ReceivedPacketTypeEnum.GUI_NAK:
                                         Process_NAK(packet);
@@ -1665,7 +1660,7 @@ namespace libPrivifen
             for (int i = 0; i < inumjudges; i++)
             {
                 int.TryParse(SerialPort.AsciiByteArrayToString(packet.GetRange(11 + i, 1).ToArray()), out JudgeValue);
-                _judgestatus[i] = (JudgeValue == 0) ? false : true; //0 = Inactive, 1 = Active
+                _judgestatus[i] = JudgeValue != 0; //0 = Inactive, 1 = Active
                 
                 OnJudgeStatus(new JudgeStatusEventArgs(i + 1, JudgeValue));
             }
