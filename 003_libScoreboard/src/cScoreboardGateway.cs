@@ -165,7 +165,7 @@ namespace libScoreboard
                 }
                 _islistening = false;
             }
-            catch (Exception ex) { }
+            catch (Exception) { }
         }
 
         /// <summary>
@@ -175,16 +175,14 @@ namespace libScoreboard
         /// </summary>
         private void Beacon(int serverPort)
         {
-            // Each beacon builds its payload in its own writer, so two beacon threads never share one.
-            nsoftware.IPWorks.Json json = new nsoftware.IPWorks.Json();
-
-            int brdPort = (int)_beaconport;
-            UdpClient beaconListner = new UdpClient();
+            int brdPort = _beaconport;
+            UdpClient beaconClient = new UdpClient();
             // Binding to any address on an ephemeral port gives the socket a local endpoint, so a
             // display answering the broadcast can reply to it.
-            beaconListner.Client.Bind(new IPEndPoint(IPAddress.Any, 0)); //<-- Has to be this if we want a Broadcast Response
+            beaconClient.Client.Bind(new IPEndPoint(IPAddress.Any, 0)); //<-- Has to be this if we want a Broadcast Response
 
-            json = new nsoftware.IPWorks.Json();
+            // Each beacon builds its payload in its own writer, so two beacon threads never share one.
+            nsoftware.IPWorks.Json json = new nsoftware.IPWorks.Json();
             json.RuntimeLicense = "YOUR_IPWORKS_RUNTIME_LICENSE";
             json.StartObject();
             json.PutProperty("name", "melbeDex Server", 2);
@@ -228,7 +226,7 @@ namespace libScoreboard
                 // runs on a background thread where an unhandled exception would end the process.
                 // The address is the host's appSettings "libScoreboard.BeaconAddress", by default the
                 // broadcast address.
-                beaconListner.Send(b, b.Length, ConfigurationManager.AppSettings["libScoreboard.BeaconAddress"] ?? "255.255.255.255", brdPort);
+                beaconClient.Send(b, b.Length, ConfigurationManager.AppSettings["libScoreboard.BeaconAddress"] ?? "255.255.255.255", brdPort);
             }
             catch (Exception exp)
             {
@@ -236,7 +234,7 @@ namespace libScoreboard
             }
             finally
             {
-                beaconListner.Close();
+                beaconClient.Close();
             }
         }
 
@@ -269,7 +267,7 @@ namespace libScoreboard
                 tcpserver.OnDisconnected += Tcpserver_OnDisconnected;
                 tcpserver.OnError += Tcpserver_OnError;
                 tcpserver.Linger = false;
-                tcpserver.LocalPort = (int)_serverport;
+                tcpserver.LocalPort = _serverport;
 
                 tcpserver.StartListening();
             }
@@ -287,7 +285,7 @@ namespace libScoreboard
                 {
                     tcpserver.Shutdown();
                 }
-                catch (Exception exp) { }
+                catch (Exception) { }
                 // The reference is cleared even if Shutdown throws, so later sends and client
                 // counts see no server and skip all socket work.
                 tcpserver = null;
@@ -306,7 +304,7 @@ namespace libScoreboard
             // report Connected, so the number raised to the host matches the remaining live
             // displays.
             short clientcount = (short)GetNumberOfConnectedClients();
-            _isconnected = (clientcount == 0) ? false : true;
+            _isconnected = clientcount != 0;
             OnClientDisconnected?.Invoke(clientcount);
         }
 
@@ -324,7 +322,7 @@ namespace libScoreboard
             if(cacheScoredDive != null) SendDataToOneClient(e.ConnectionId, cacheScoredDive);
 
             short clientcount = (short)GetNumberOfConnectedClients();
-            _isconnected = (clientcount == 0) ? false : true;
+            _isconnected = clientcount != 0;
             OnClientConnected?.Invoke(clientcount);
         }
 
@@ -448,8 +446,7 @@ namespace libScoreboard
             _startlist.NumJudges = NumJudges;
             _startlist.NumJudgesKeep = NumJudgesToKeep;
             _startlist.BoardLevels = BoardLevels;
-            List<StartlistDiver> sldlist = new List<StartlistDiver>();
-            _startlist.Divers = sldlist;
+            _startlist.Divers = new List<StartlistDiver>();
         }
 
         public void AddStartListDiver(string FirstName, string LastName, short DiverOrder, string TeamAbbr, string Teamname, string PartnerFirstname, string PartnerLastname, string DiverImage, string TeamImage)
@@ -525,8 +522,7 @@ namespace libScoreboard
             _ldrboard = new Leaderboard();
             _ldrboard.Type = "leader";
             _ldrboard.CurrentRound = CurrentRound;
-            List<LeaderDiver> ldrlist = new List<LeaderDiver>();
-            _ldrboard.Leaders = ldrlist;
+            _ldrboard.Leaders = new List<LeaderDiver>();
         }
 
         public void AddLeaderboardDiver(string FirstName, string LastName, string TeamAbbr, string TeamName, string PartnerFirstName, string PartnerLastName, float CurrentScore, short DiverOrder, short DiverRank, bool IsCut, bool DoveThisRound)
@@ -598,9 +594,9 @@ namespace libScoreboard
             int retval = 0;
             if ((tcpserver != null) && (tcpserver.Connections != null) && (tcpserver.Connections.Values.Count > 0))
             {
-                foreach (nsoftware.IPWorks.Connection stuff in tcpserver.Connections.Values)
+                foreach (nsoftware.IPWorks.Connection connection in tcpserver.Connections.Values)
                 {
-                    if (stuff.Connected)
+                    if (connection.Connected)
                     {
                         retval += 1;
                     }
@@ -622,11 +618,11 @@ namespace libScoreboard
                 dp[0] = 0x01; //SOH
                 dp[dp.GetUpperBound(0)] = 0x04; //EOT     
 
-                foreach (nsoftware.IPWorks.Connection stuff in tcpserver.Connections.Values)
+                foreach (nsoftware.IPWorks.Connection connection in tcpserver.Connections.Values)
                 {
-                    if (stuff.Connected)
+                    if (connection.Connected)
                     {
-                        tcpserver.Send(stuff.ConnectionId, dp);
+                        tcpserver.Send(connection.ConnectionId, dp);
                     }
                 }
             }
@@ -640,9 +636,9 @@ namespace libScoreboard
         {
             if ((tcpserver != null) && (tcpserver.Connections != null) && (tcpserver.Connections.Values.Count != 0))
             {
-                foreach (nsoftware.IPWorks.Connection stuff in tcpserver.Connections.Values)
+                foreach (nsoftware.IPWorks.Connection connection in tcpserver.Connections.Values)
                 {
-                    if ((stuff.ConnectionId == connectionID) && (stuff.Connected))
+                    if ((connection.ConnectionId == connectionID) && (connection.Connected))
                     {
                         byte[] dp = new byte[datapacket.Length + 2];
                         datapacket.CopyTo(dp, 1);
