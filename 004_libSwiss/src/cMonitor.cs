@@ -80,16 +80,16 @@ namespace libSwiss
         }
         public string GetEventAndCurrentDiverData()
         {
-            //returns current diver data (compettor order, compettor name, etc.)
+            //returns current diver data (competitor order, competitor name, etc.)
             string s = string.Empty;
             try
             {
-                string sFullFIleName = $"{_filepath}\\{_filename}";
-                if (File.Exists(sFullFIleName))
+                string sFullFileName = $"{_filepath}\\{_filename}";
+                if (File.Exists(sFullFileName))
                 {
                     XmlDocument doc = new XmlDocument();
-                    doc.Load(sFullFIleName);
-                    List<string> d = new List<string>() {
+                    doc.Load(sFullFileName);
+                    List<string> fields = new List<string>() {
                         doc.SelectSingleNode("data/Diving_CompetitionTitle").InnerText,
                         doc.SelectSingleNode("data/Diving_Round").InnerText,
                         doc.SelectSingleNode("data/Diving_NextDiverOrder1").InnerText,
@@ -97,7 +97,7 @@ namespace libSwiss
                         doc.SelectSingleNode("data/Diving_NextDiverDive").InnerText,
                         doc.SelectSingleNode("data/Diving_NextDiverDD").InnerText
                     };
-                    s = String.Join("|", d);
+                    s = String.Join("|", fields);
                 }
             }
             catch (Exception ex)
@@ -155,8 +155,7 @@ namespace libSwiss
             using (FileStream fs = new FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
             using (StreamReader sr = new StreamReader(fs))
             {
-                string s = sr.ReadToEnd();
-                return s;
+                return sr.ReadToEnd();
             }
         }
         protected virtual void ParseEventFile()
@@ -184,7 +183,7 @@ namespace libSwiss
             {
                 if (bxml)
                 {
-                    List<string> d = new List<string>() {
+                    List<string> fields = new List<string>() {
                         doc.SelectSingleNode("data/Diving_Round").InnerText,
                         doc.SelectSingleNode("data/Diving_NextDiverOrder1").InnerText,
                         doc.SelectSingleNode("data/Diving_NextDiver").InnerText,
@@ -207,7 +206,7 @@ namespace libSwiss
                         doc.SelectSingleNode("data/Diving_PreviousDiverDiveScore").InnerText,
                         doc.SelectSingleNode("data/Diving_PreviousDiverTotalScore").InnerText
                     };
-                    string s = String.Join("|", d);
+                    string s = String.Join("|", fields);
 
                     //false positive data can come in from SWISS let's make sure we do not react on something we heard before
                     if (_lastdatapacket != s)
