@@ -23,7 +23,7 @@ namespace ManageLicense
     public interface iManageLicense
     {
         void LoadLicenseFile(string licensepath);
-        //funtion to Check if license is demo or not
+        //function to Check if license is demo or not
         bool IsDemo();
 
         //function to get license information 
